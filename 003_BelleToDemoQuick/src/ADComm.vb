@@ -15,6 +15,13 @@ Public Class ADComm
     ''' Type of Serial I/O (USB、NetWork or Com)
     ''' </summary>
     Public Shared CommType As Integer = 0
+    ''' <summary>
+    ''' Values of CommType, as InitSio takes them
+    ''' </summary>
+    Public Enum eCommType
+        USBSerial = 0
+        SerialPort = 2
+    End Enum
 #End Region
 
 #Region "Static Function"
@@ -367,7 +374,7 @@ Public Class ADComm
         ' parameter bytes.
         Dim Param As New List(Of Byte)()
         ' Mode "I" sends 0, and every other mode sends 2.
-        If (RcpBase.Mode.Equals("I")) Then
+        If (RcpBase.Mode.Equals("I"c)) Then
             Param.Add(&H0)
         Else
             'ISO18000-6B
@@ -386,7 +393,7 @@ Public Class ADComm
     ''' <returns></returns>
     Public Shared Function UnSelectMatchEpc() As Boolean
         Dim param As New List(Of Byte)()
-        If (RcpBase.Mode.Equals("I")) Then
+        If (RcpBase.Mode.Equals("I"c)) Then
             param.Add(CByte(&H0)) 'ISO18000-6C
         Else
             param.Add(CByte(&H2)) 'ISO18000-6B

@@ -125,11 +125,11 @@ Public Class FormConnect
             End While
         Catch ex As Exception
         Finally
-            ' Closing the broadcaster and removing the handler stop further discovery replies from
-            ' reaching the form after the wait ends.
+            ' Removing the handler, then closing the broadcaster, stop further discovery replies and
+            ' the close's own events from reaching the form, which may be closed by now.
             If Netcom IsNot Nothing Then
-                Netcom.Close()
                 RemoveHandler Netcom.NetEvent, AddressOf NetBroadcast_NetEvent
+                Netcom.Close()
                 Netcom = Nothing
             End If
         End Try

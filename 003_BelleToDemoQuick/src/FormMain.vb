@@ -79,7 +79,7 @@ Public Class FormMain
     End Sub
 
     Private Sub ADComm_TxRspParsed(sender As Object, e As BelleTo.Rcp.ProtocolEventArgs)
-        ADComm.AppendTrace("Tx> " & Rcp.TagInfo.ByteArrayToHexString(e.Data), RtxtRes)
+        ADComm.AppendTrace("Tx> " & Net.NetConvert.ByteArrayToHexString(e.Data), RtxtRes)
     End Sub
 
     Private Sub ADComm_RxRspParsed(sender As Object, e As BelleTo.Rcp.ProtocolEventArgs)
@@ -91,12 +91,12 @@ Public Class FormMain
         ' On the UI thread the reply is handled directly; from any other thread it is queued to
         ' the UI thread.
         If Not Me.InvokeRequired Then
-            ADComm.AppendTrace("Rx> " & Rcp.TagInfo.ByteArrayToHexString(e.Data), RtxtRes)
+            ADComm.AppendTrace("Rx> " & Net.NetConvert.ByteArrayToHexString(e.Data), RtxtRes)
             ParseRsp(e.Protocol)
         Else
             Me.BeginInvoke(New MethodInvoker(Sub()
                                                  Try
-                                                     ADComm.AppendTrace("Rx> " & Rcp.TagInfo.ByteArrayToHexString(e.Data), RtxtRes)
+                                                     ADComm.AppendTrace("Rx> " & Net.NetConvert.ByteArrayToHexString(e.Data), RtxtRes)
                                                      ParseRsp(e.Protocol)
                                                  Catch ex As Exception
                                                      Console.WriteLine(ex.ToString)
@@ -150,11 +150,13 @@ Public Class FormMain
                     If (protocol.Length > 0) Then
                         BtnChangeWorkMode.Enabled = True
                         ' Payload byte 1 is the work mode: 0 means command mode, which enables
-                        ' Inventory; any other value enables the auto-read panel instead.
+                        ' Inventory; any other value enables the auto-read panel instead. It is read
+                        ' from the payload, since Mono reports the panels as disabled while the
+                        ' connect dialog is modal.
                         PnlCommandRead.Enabled = (protocol.Payload(1) = 0)
-                        PnlAutoRead.Enabled = (Not PnlCommandRead.Enabled)
+                        PnlAutoRead.Enabled = (protocol.Payload(1) <> 0)
 
-                        If PnlCommandRead.Enabled Then
+                        If protocol.Payload(1) = 0 Then
                             BtnChangeWorkMode.Text = "Switch to Active"
                         Else
                             BtnChangeWorkMode.Text = "Switch to Command"
@@ -272,7 +274,7 @@ Public Class FormMain
     Private Sub BtnSelectTag_Click(sender As Object, e As EventArgs) Handles BtnSelectTag.Click
         ' Set before sending, because the reply handler reads it.
         selectAction = 0
-        Dim tosearch() As Byte = Rcp.TagInfo.HexStringToByteArray(TxtSelectTag.Text)
+        Dim tosearch() As Byte = Net.NetConvert.HexStringToByteArray(TxtSelectTag.Text)
         ' An empty EPC sends nothing.
         If (tosearch Is Nothing Or tosearch.Length = 0) Then
             Return
@@ -285,7 +287,7 @@ Public Class FormMain
         Me.TxtDataHex.Text = String.Empty
 
         '[ACPW | MEM | SA | LEN]
-        Dim AP As Byte() = Rcp.TagInfo.HexStringToByteArray(Me.TxtAccessPwd.Text)
+        Dim AP As Byte() = Net.NetConvert.HexStringToByteArray(Me.TxtAccessPwd.Text)
         ' The list items are ordered 0-Reserved to 3-User, so the index is the memory bank number.
         Dim MEM As Byte = CByte(Me.CmbMem.SelectedIndex)
         ' Start and length must fit in 0–255. Larger values or non-numeric text throw.
@@ -307,11 +309,11 @@ Public Class FormMain
 
     Private Sub BtnWrite_Click(sender As Object, e As EventArgs) Handles BtnWrite.Click
         '[ACPW | MEM | SA | LEN | DATA]
-        Dim AP As Byte() = Rcp.TagInfo.HexStringToByteArray(Me.TxtAccessPwd.Text)
+        Dim AP As Byte() = Net.NetConvert.HexStringToByteArray(Me.TxtAccessPwd.Text)
         Dim MEM As Byte = CByte(Me.CmbMem.SelectedIndex)
         Dim SA As Byte = Convert.ToInt32(Me.TxtStart.Text)
         Dim LEN As Byte = Convert.ToInt32(Me.TxtLength.Text) '计算出的长度 , 或指定的写入数据长度
-        Dim DATA As Byte() = Rcp.TagInfo.HexStringToByteArray(Me.TxtDataHex.Text)
+        Dim DATA As Byte() = Net.NetConvert.HexStringToByteArray(Me.TxtDataHex.Text)
         ' Converts the data's byte count to words, overriding whatever was typed in Length, e.g.
         ' 12 bytes gives 6. The Double result is rounded to Byte, so an odd count such as 5 bytes
         ' gives 2.

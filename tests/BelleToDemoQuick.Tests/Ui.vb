@@ -1,0 +1,102 @@
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The program's UI thread for the tests: forms are made and clicked on it, as a user would, while
+''' the test thread waits for what they show.
+''' </summary>
+Public Module Ui
+    Private ReadOnly Pump As Control = StartThread()
+
+    Private Function StartThread() As Control
+        Dim ctl As Control = Nothing
+        Dim ready As New ManualResetEvent(False)
+        Dim t As New Thread(Sub()
+                                ctl = New Control()
+                                ctl.CreateControl()
+                                ready.Set()
+                                Application.Run()
+                            End Sub) With {.IsBackground = True}
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        ready.WaitOne()
+        Return ctl
+    End Function
+
+    Public Function Run(Of T)(f As Func(Of T)) As T
+        Return CType(Pump.Invoke(f), T)
+    End Function
+
+    Public Sub Run(a As Action)
+        Pump.Invoke(a)
+    End Sub
+
+    ''' <summary>Clicks without waiting for the click to end, for clicks that open a modal dialog.</summary>
+    Public Sub ClickLater(form As Form, name As String)
+        Pump.BeginInvoke(New Action(Sub() Find(Of Button)(form, name).PerformClick()))
+    End Sub
+
+    Public Sub Click(form As Form, name As String)
+        Run(Sub() Find(Of Button)(form, name).PerformClick())
+    End Sub
+
+    Public Function Find(Of T As Control)(form As Form, name As String) As T
+        Return CType(form.Controls.Find(name, True)(0), T)
+    End Function
+
+    Public Function Text(form As Form, name As String) As String
+        Return Run(Function() Find(Of Control)(form, name).Text)
+    End Function
+
+    Public Function WaitFor(condition As Func(Of Boolean), Optional timeoutMs As Integer = 8000) As Boolean
+        Dim until As Date = Date.Now.AddMilliseconds(timeoutMs)
+        Do
+            If Run(condition) Then Return True
+            Thread.Sleep(50)
+        Loop While Date.Now < until
+        Return False
+    End Function
+
+    Public Function OpenForm(Of T As Form)() As T
+        Dim found As T = Nothing
+        WaitFor(Function()
+                    found = Application.OpenForms.OfType(Of T)().FirstOrDefault(Function(f) f.Visible)
+                    Return found IsNot Nothing
+                End Function)
+        Return found
+    End Function
+
+    ''' <summary>Starts the program's main form; its connect dialog opens over it.</summary>
+    Public Function ShowMain() As FormMain
+        Dim main As FormMain = Run(Function()
+                                       Dim f As New FormMain()
+                                       f.Show()
+                                       Return f
+                                   End Function)
+        Return main
+    End Function
+
+    ''' <summary>Fills the open connect dialog for the NET Interface and clicks OK.</summary>
+    Public Sub ConnectNet(host As String, port As Integer)
+        Dim dialog As FormConnect = OpenForm(Of FormConnect)()
+        Run(Sub()
+                Find(Of ComboBox)(dialog, "CmbCommChoice").SelectedIndex = 1
+                Find(Of ComboBox)(dialog, "CmbRemoteIP").Text = host
+                Find(Of TextBox)(dialog, "TxtRemotePort").Text = port.ToString()
+            End Sub)
+        Click(dialog, "BtnOK")
+    End Sub
+
+    Public Function Log(main As FormMain) As String
+        Return Text(main, "RtxtRes")
+    End Function
+
+    ''' <summary>Disconnects if connected and closes the main form.</summary>
+    Public Sub Close(main As FormMain)
+        Run(Sub()
+                ADComm.DisConnectSio()
+                main.Close()
+            End Sub)
+    End Sub
+End Module
