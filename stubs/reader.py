@@ -2,15 +2,29 @@
 """Stand-in for the RFID reader: a device, not rebuilt here.
 
 It speaks the reader's frame over TCP (head 0x7C, address low and high byte, code, type,
-payload length, payload, additive checksum) and answers each command from its own state:
-  0x82  device information: the payload RcpBase reads (address, mode, type, class, version)
-  0x81  work parameters: get (type 0x32) returns them, byte 1 is the work mode (0 = command mode)
-A frame addressed to another reader is ignored; 0xFFFF reaches every reader.
+payload length, payload, additive checksum) and answers each command from its own state and
+the tags in its field (the payloads are those RcpBase reads):
+  0x82  device information: address, mode, type, class, version
+  0x81  work parameters: get (type 0x32) returns them, byte 1 is the work mode (0 = command
+        mode); set (0x31) stores the bytes given. In active mode (work mode not 0) it reports
+        the tags by itself (code 0x20, type 2) at a steady pace; 0x34 00 pauses, 0x34 01 goes on
+  0x20  inventory: a report (type 5, payload the EPC) per tag, then an end frame
+  0x2D  select [mode][EPC length][EPC]: only that tag answers; length 0 clears the filter
+  0x21  read and 0x22 write [access password (4)][bank][start word][word count][data]: on the
+        selected tag, else the first; a wrong password or words past the bank give type 1
+  0x50  the power; 0x51 sets it
+A reply of type 0 is success. A frame addressed to another reader is ignored; 0xFFFF reaches
+every reader.
+
+A tag is EPC[:TID[:USER[:PASSWORD]]] in hex, whole words (--tag, or a line of --tags FILE).
+Its banks: 0 reserved (kill password, access password at words 2-3), 1 EPC (CRC, PC, the EPC
+from word 2), 2 TID, 3 User.
 """
 import argparse
 import socket
 import socketserver
 import threading
+import time
 
 HEAD = 0x7C
 BROADCAST = 0xFFFF
@@ -47,6 +61,22 @@ def frames(buffer):
         yield f[1] | f[2] << 8, f[3], f[4], f[6:size - 1]
 
 
+class Tag:
+    def __init__(self, text, index):
+        parts = text.split(":") + [""] * 3
+        epc = bytes.fromhex(parts[0])
+        tid = bytes.fromhex(parts[1] or "E2801100%08X" % index)
+        user = bytes.fromhex(parts[2] or "00" * 16)
+        password = bytes.fromhex(parts[3] or "00000000")
+        pc = (len(epc) // 2) << 11
+        self.banks = [bytearray(4) + password, bytearray(2) + pc.to_bytes(2, "big") + epc,
+                      bytearray(tid), bytearray(user)]
+
+    @property
+    def epc(self):
+        return bytes(self.banks[1][4:4 + 2 * (self.banks[1][2] >> 3)])
+
+
 class Reader:
     def __init__(self, args):
         self.address = args.address
@@ -55,6 +85,41 @@ class Reader:
         self.lock = threading.Lock()
         self.params = bytearray(12)
         self.params[0] = 6
+        self.power = args.power
+        self.paused = False
+        self.filter = None
+        self.tags = [Tag(t, i) for i, t in enumerate(args.tag)]
+        if args.tags:
+            with open(args.tags) as f:
+                lines = [line.split("#")[0].strip() for line in f]
+            self.tags += [Tag(t, len(self.tags) + i) for i, t in enumerate(l for l in lines if l)]
+
+    def field(self):
+        """The tags that the select filter lets through."""
+        return [t for t in self.tags if self.filter is None or t.epc == self.filter]
+
+    def reports(self):
+        """The reports that active mode sends by itself now."""
+        with self.lock:
+            if self.params[1] == 0 or self.paused:
+                return []
+            return [frame(self.address, 0x20, 2, t.epc) for t in self.field()]
+
+    def access(self, payload, write):
+        """Reads or writes the words a 0x21/0x22 payload names; the reply's type and payload."""
+        tags = self.field()
+        if len(payload) < 7 or not tags:
+            return 1, b""
+        tag, bank, start, count = tags[0], payload[4], payload[5] * 2, payload[6] * 2
+        if bank > 3 or payload[:4] != tag.banks[0][4:8] or start + count > len(tag.banks[bank]):
+            return 1, b""
+        if not write:
+            return 0, bytes(tag.banks[bank][start:start + count])
+        data = payload[7:7 + count]
+        if len(data) != count:
+            return 1, b""
+        tag.banks[bank][start:start + count] = data
+        return 0, b""
 
     def info(self):
         version = self.version.encode("ascii")[:27]
@@ -71,12 +136,33 @@ class Reader:
                 return reply(0, self.info())
             if code == 0x81 and type_ == 0x32:
                 return reply(0, self.params)
+            if code == 0x81 and type_ == 0x31:
+                self.params[:len(payload)] = payload
+                self.paused = False
+                return reply(0)
+            if code == 0x20:
+                return [frame(self.address, 0x20, 5, t.epc) for t in self.field()] + reply(0)
+            if code == 0x34 and len(payload) == 1:
+                self.paused = payload[0] == 0
+                return reply(0)
+            if code == 0x2D and len(payload) >= 2:
+                self.filter = bytes(payload[2:2 + payload[1]]) if payload[1] else None
+                return reply(0)
+            if code in (0x21, 0x22):
+                return reply(*self.access(payload, code == 0x22))
+            if code == 0x50:
+                return reply(0, bytes([self.power]))
+            if code == 0x51 and len(payload) == 1:
+                self.power = payload[0]
+                return reply(0)
         return reply(1)
 
 
 def serve_tcp(reader, host, port):
     class Handler(socketserver.BaseRequestHandler):
         def handle(self):
+            self.send_lock = threading.Lock()
+            threading.Thread(target=self.active, daemon=True).start()
             buffer = bytearray()
             while True:
                 data = self.request.recv(4096)
@@ -84,8 +170,21 @@ def serve_tcp(reader, host, port):
                     return
                 buffer += data
                 for command in list(frames(buffer)):
-                    for f in reader.handle(*command):
-                        self.request.sendall(f)
+                    self.send(reader.handle(*command))
+
+        def send(self, replies):
+            with self.send_lock:
+                for f in replies:
+                    self.request.sendall(f)
+
+        def active(self):
+            """Sends the tag reports of active mode while the connection lasts."""
+            try:
+                while True:
+                    time.sleep(0.3)
+                    self.send(reader.reports())
+            except OSError:
+                pass
 
     socketserver.ThreadingTCPServer.allow_reuse_address = True
     socketserver.ThreadingTCPServer.daemon_threads = True
@@ -101,6 +200,9 @@ def main():
     p.add_argument("--address", type=int, default=1, help="reader address (0-65534)")
     p.add_argument("--mode", default="I", help="mode letter, I for ISO18000-6C")
     p.add_argument("--version", default="1.0.0", help="firmware version")
+    p.add_argument("--power", type=int, default=26, help="transmit power")
+    p.add_argument("--tag", action="append", default=[], help="a tag: EPC[:TID[:USER[:PASSWORD]]] in hex")
+    p.add_argument("--tags", help="a file of tags, one a line in the form of --tag")
     args = p.parse_args()
     serve_tcp(Reader(args), args.host, args.port)
 

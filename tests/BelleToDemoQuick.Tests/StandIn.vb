@@ -35,3 +35,24 @@ Public Class StandIn
         proc.WaitForExit()
     End Sub
 End Class
+
+''' <summary>The program's main form, connected over TCP to a stand-in started with args.</summary>
+Public Class Session
+    Implements IDisposable
+
+    Public ReadOnly Reader As StandIn
+    Public ReadOnly Main As FormMain
+
+    Public Sub New(args As String)
+        Reader = New StandIn(args)
+        Main = ShowMain()
+        ConnectNet(StandIn.Host, StandIn.Port)
+        ' The work parameters, read last on connect, enable the mode button.
+        WaitFor(Function() Find(Of Button)(Main, "BtnChangeWorkMode").Enabled)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Close(Main)
+        Reader.Dispose()
+    End Sub
+End Class
