@@ -1,9 +1,10 @@
 #!/usr/bin/env python3
 """Stand-in for the RFID reader: a device, not rebuilt here.
 
-It speaks the reader's frame over TCP (head 0x7C, address low and high byte, code, type,
-payload length, payload, additive checksum) and answers each command from its own state and
-the tags in its field (the payloads are those RcpBase reads):
+It speaks the reader's frame (head 0x7C, address low and high byte, code, type, payload
+length, payload, additive checksum) over TCP, and with --serial also on a pseudo-terminal;
+it answers each command from its own state and the tags in its field (the payloads are those
+RcpBase reads):
   0x82  device information: address, mode, type, class, version
   0x81  work parameters: get (type 0x32) returns them, byte 1 is the work mode (0 = command
         mode); set (0x31) stores the bytes given. In active mode (work mode not 0) it reports
@@ -21,10 +22,14 @@ Its banks: 0 reserved (kill password, access password at words 2-3), 1 EPC (CRC,
 from word 2), 2 TID, 3 User.
 """
 import argparse
-import socket
+import atexit
+import os
+import signal
 import socketserver
+import sys
 import threading
 import time
+import tty
 
 HEAD = 0x7C
 BROADCAST = 0xFFFF
@@ -158,33 +163,54 @@ class Reader:
         return reply(1)
 
 
+def serve(reader, recv, send):
+    """Answers the commands that recv brings through send, and sends the tag reports of
+    active mode meanwhile, while the link lasts."""
+    lock = threading.Lock()
+
+    def send_all(replies):
+        with lock:
+            for f in replies:
+                send(f)
+
+    def active():
+        try:
+            while True:
+                time.sleep(0.3)
+                send_all(reader.reports())
+        except OSError:
+            pass
+
+    threading.Thread(target=active, daemon=True).start()
+    buffer = bytearray()
+    while True:
+        data = recv()
+        if not data:
+            return
+        buffer += data
+        for command in list(frames(buffer)):
+            send_all(reader.handle(*command))
+
+
+def serve_serial(reader, link):
+    """Serves the reader on a pseudo-terminal, linked as link (a /dev/ttyUSB name lists it
+    among the serial ports)."""
+    master, slave = os.openpty()
+    tty.setraw(slave)
+    if os.path.lexists(link):
+        os.remove(link)
+    os.symlink(os.ttyname(slave), link)
+    atexit.register(os.remove, link)
+    print("reader stand-in on %s" % link, flush=True)
+    # The slave end stays open here, so the link lives on while the program closes and reopens it.
+    threading.Thread(target=serve, args=(reader, lambda: os.read(master, 4096), lambda b: os.write(master, b)),
+                     daemon=True).start()
+
+
 def serve_tcp(reader, host, port):
     class Handler(socketserver.BaseRequestHandler):
         def handle(self):
-            self.send_lock = threading.Lock()
-            threading.Thread(target=self.active, daemon=True).start()
-            buffer = bytearray()
-            while True:
-                data = self.request.recv(4096)
-                if not data:
-                    return
-                buffer += data
-                for command in list(frames(buffer)):
-                    self.send(reader.handle(*command))
-
-        def send(self, replies):
-            with self.send_lock:
-                for f in replies:
-                    self.request.sendall(f)
-
-        def active(self):
-            """Sends the tag reports of active mode while the connection lasts."""
-            try:
-                while True:
-                    time.sleep(0.3)
-                    self.send(reader.reports())
-            except OSError:
-                pass
+            serve(reader, lambda: self.request.recv(4096), self.request.sendall)
 
     socketserver.ThreadingTCPServer.allow_reuse_address = True
     socketserver.ThreadingTCPServer.daemon_threads = True
@@ -203,8 +229,13 @@ def main():
     p.add_argument("--power", type=int, default=26, help="transmit power")
     p.add_argument("--tag", action="append", default=[], help="a tag: EPC[:TID[:USER[:PASSWORD]]] in hex")
     p.add_argument("--tags", help="a file of tags, one a line in the form of --tag")
+    p.add_argument("--serial", help="also serve on a pseudo-terminal linked here, e.g. /dev/ttyUSB9")
     args = p.parse_args()
-    serve_tcp(Reader(args), args.host, args.port)
+    reader = Reader(args)
+    signal.signal(signal.SIGTERM, lambda *_: sys.exit(0))
+    if args.serial:
+        serve_serial(reader, args.serial)
+    serve_tcp(reader, args.host, args.port)
 
 
 if __name__ == "__main__":
