@@ -17,6 +17,9 @@ RcpBase reads):
 A reply of type 0 is success. A frame addressed to another reader is ignored; 0xFFFF reaches
 every reader.
 
+Its network modules answer the searches of NetBroadcast on UDP, each with its own MAC and the
+stand-in's IP: UsrNet (port 1500), CH9121 (50000), AD8285 and UsrWifi (48899).
+
 A tag is EPC[:TID[:USER[:PASSWORD]]] in hex, whole words (--tag, or a line of --tags FILE).
 Its banks: 0 reserved (kill password, access password at words 2-3), 1 EPC (CRC, PC, the EPC
 from word 2), 2 TID, 3 User.
@@ -25,6 +28,7 @@ import argparse
 import atexit
 import os
 import signal
+import socket
 import socketserver
 import sys
 import threading
@@ -34,6 +38,10 @@ import tty
 HEAD = 0x7C
 BROADCAST = 0xFFFF
 TYPE, CLASS = 8, 1
+USRNET_MAC, USRNET_TITLE = "5E45A2000001", b"AD-NET"
+CH_MAC, CH_FLAG, CH_NAME, CH_VERSION = "5E45A2000002", b"CH9121_CFG_FLAG", b"CH9121", 5
+AD_MAC, AD_INFO = "5E:45:A2:00:00:03", "AD8285,1.0"
+WIFI_MAC, WIFI_INFO = "5E:45:A2:00:00:04", "AD-WIFI-01,1.0.1,2"
 
 
 def checksum(data):
@@ -207,6 +215,48 @@ def serve_serial(reader, link):
                      daemon=True).start()
 
 
+class Modules:
+    """The reader's four network modules, as the search of NetBroadcast finds them: each answers
+    its own search with its own MAC and the stand-in's IP address."""
+
+    def __init__(self, ip):
+        self.ip = socket.inet_aton(ip)
+        self.ip_text = ip
+
+    def answer(self, port, data):
+        """The reply to a datagram on port, or None."""
+        if port == 1500 and data == bytes([0xFF, 0x01, 0x01, 0x02]):
+            # UsrNet: 0xFF, length 36, 0x01, then IP, MAC, firmware version, title (19 bytes)
+            return (bytes([0xFF, 36, 0x01]) + self.ip + bytes.fromhex(USRNET_MAC)
+                    + bytes([1, 2, 3, 4]) + USRNET_TITLE.ljust(19, b"\0"))
+        if port == 50000 and data[:15] == CH_FLAG and len(data) > 16 and data[16] == 4:
+            # CH9121: flag, 0x84, MAC, local MAC, block length, block (IP, name), version byte
+            block = self.ip + CH_NAME
+            return (CH_FLAG.ljust(16, b"\0") + bytes([0x84]) + bytes.fromhex(CH_MAC) + bytes(6)
+                    + bytes([len(block)]) + block + bytes([CH_VERSION]))
+        if port == 48899 and data == b"HF-A11ASSISTHREAD":
+            return ("%s,%s,%s" % (self.ip_text, WIFI_MAC, WIFI_INFO)).encode()
+        if port == 48899 and any(code == 231 for _, code, _, _ in frames(bytearray(data))):
+            return frame(BROADCAST, 231, 0, ("%s,%s,%s" % (self.ip_text, AD_MAC, AD_INFO)).encode())
+        return None
+
+
+def serve_udp(modules, port):
+    sock = socket.socket(socket.AF_INET, socket.SOCK_DGRAM)
+    sock.setsockopt(socket.SOL_SOCKET, socket.SO_REUSEADDR, 1)
+    # Bound to every address of the stand-in's host, so that broadcasts reach it.
+    sock.bind(("", port))
+
+    def loop():
+        while True:
+            data, peer = sock.recvfrom(2048)
+            reply = modules.answer(port, data)
+            if reply:
+                sock.sendto(reply, peer)
+
+    threading.Thread(target=loop, daemon=True).start()
+
+
 def serve_tcp(reader, host, port):
     class Handler(socketserver.BaseRequestHandler):
         def handle(self):
@@ -235,6 +285,9 @@ def main():
     signal.signal(signal.SIGTERM, lambda *_: sys.exit(0))
     if args.serial:
         serve_serial(reader, args.serial)
+    modules = Modules(args.host)
+    for port in (1500, 50000, 48899):
+        serve_udp(modules, port)
     serve_tcp(reader, args.host, args.port)
 
 

@@ -246,14 +246,16 @@ namespace BelleTo.Net
         /// <param name="e">The <see cref="NetEventArgs"/> instance containing the event data.</param>
         private void NetUdpClient_NetEvent(object sender, NetEventArgs e)
         {
-            // Only datagrams flagged as broadcast replies are parsed into device details. Every
-            // event, parsed or not, is still forwarded to NetEvent subscribers.
+            // Only datagrams flagged as broadcast replies are parsed into device details; a parsed
+            // one goes on as DeviceOn with its NetParam. Every event, parsed or not, is still
+            // forwarded to NetEvent subscribers.
             if (e.Status == NetState.Boardcast)
             {
                 NetParam param = new NetParam(BctType.NON, e.LocalEP, e.RemoteEP);
                 if (RecvBroadcast(ref param, e.Datagram))
                 {
                     e.Param = param;
+                    e.Status = NetState.DeviceOn;
                     AddBctParam(param);
                 }
             }

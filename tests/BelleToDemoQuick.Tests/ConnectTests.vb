@@ -32,3 +32,24 @@ Public Class ConnectTests
         Close(main)
     End Sub
 End Class
+
+Public Class NetSearchTests
+    <Fact>
+    Public Sub NetInterfaceListsTheReaderOnceAndConnects()
+        Using reader As New StandIn("--address 7 --version 2.1.0")
+            Dim main As FormMain = ShowMain()
+            Dim dialog As FormConnect = OpenForm(Of FormConnect)()
+            Run(Sub() Find(Of ComboBox)(dialog, "CmbCommChoice").SelectedIndex = 1)
+            Dim ip As ComboBox = Find(Of ComboBox)(dialog, "CmbRemoteIP")
+            Assert.True(WaitFor(Function() ip.SelectedIndex = 0))
+            ' The reader's four modules answer; its address is listed once.
+            Threading.Thread.Sleep(500)
+            Assert.Equal({StandIn.Host}, Run(Function() ip.Items.Cast(Of Object)().Select(Function(i) i.ToString()).ToArray()))
+            Assert.Equal(StandIn.Host, Run(Function() ip.Text))
+            Assert.Equal(StandIn.Port.ToString(), Text(dialog, "TxtRemotePort"))
+            Click(dialog, "BtnOK")
+            Assert.True(WaitFor(Function() main.Text.EndsWith("Address: 7]")), Run(Function() main.Text))
+            Close(main)
+        End Using
+    End Sub
+End Class

@@ -77,11 +77,16 @@ Public Module Ui
         Return main
     End Function
 
-    ''' <summary>Fills the open connect dialog for the NET Interface and clicks OK.</summary>
+    ''' <summary>
+    ''' Chooses the NET Interface in the open connect dialog, gives the search the time a user
+    ''' would to list the reader's modules, then fills in host and port and clicks OK.
+    ''' </summary>
     Public Sub ConnectNet(host As String, port As Integer)
         Dim dialog As FormConnect = OpenForm(Of FormConnect)()
+        Run(Sub() Find(Of ComboBox)(dialog, "CmbCommChoice").SelectedIndex = 1)
+        WaitFor(Function() Find(Of ComboBox)(dialog, "CmbRemoteIP").Items.Count > 0, 2000)
+        Thread.Sleep(300)
         Run(Sub()
-                Find(Of ComboBox)(dialog, "CmbCommChoice").SelectedIndex = 1
                 Find(Of ComboBox)(dialog, "CmbRemoteIP").Text = host
                 Find(Of TextBox)(dialog, "TxtRemotePort").Text = port.ToString()
             End Sub)
