@@ -18,7 +18,10 @@ A reply of type 0 is success. A frame addressed to another reader is ignored; 0x
 every reader.
 
 Its network modules answer the searches of NetBroadcast on UDP, each with its own MAC and the
-stand-in's IP: UsrNet (port 1500), CH9121 (50000), AD8285 and UsrWifi (48899).
+stand-in's IP: UsrNet (port 1500), CH9121 (50000), AD8285 and UsrWifi (48899). They keep the
+settings that NetTranU, NetTranCH and NetTranW read and write: UsrNet its six blocks behind user
+admin, password admin (a reset brings back the first ones), CH9121 its three blocks by MAC,
+UsrWifi its AT settings after the handshake.
 
 A tag is EPC[:TID[:USER[:PASSWORD]]] in hex, whole words (--tag, or a line of --tags FILE).
 Its banks: 0 reserved (kill password, access password at words 2-3), 1 EPC (CRC, PC, the EPC
@@ -42,6 +45,13 @@ USRNET_MAC, USRNET_TITLE = "5E45A2000001", b"AD-NET"
 CH_MAC, CH_FLAG, CH_NAME, CH_VERSION = "5E45A2000002", b"CH9121_CFG_FLAG", b"CH9121", 5
 AD_MAC, AD_INFO = "5E:45:A2:00:00:03", "AD8285,1.0"
 WIFI_MAC, WIFI_INFO = "5E:45:A2:00:00:04", "AD-WIFI-01,1.0.1,2"
+# UsrNet settings blocks by the command that sets them: name and size
+USRNET_BLOCKS = {0x05: ("base", 64), 0x06: ("data", 64), 0x21: ("heart", 32), 0x22: ("httpd", 32),
+                 0x23: ("httphead", 128), 0x25: ("mqtt", 224)}
+USRNET_LOGIN = b"admin\0admin\0"
+CH_BLOCKS = (("hw", 74), ("port1", 65), ("port2", 65))
+WIFI_SETTINGS = {"WMODE": "AP", "UART": "57600,8,1,None,NFC", "NETP": "TCP,Server,49152,0.0.0.0",
+                 "WAP": "11BGN,AD-WIFI,AUTO", "MID": "AD-WIFI-01", "VER": "1.0.1"}
 
 
 def checksum(data):
@@ -222,9 +232,70 @@ class Modules:
     def __init__(self, ip):
         self.ip = socket.inet_aton(ip)
         self.ip_text = ip
+        self.lock = threading.Lock()
+        self.usrnet = self.usrnet_first()
+        self.ch = {name: bytes((i * 7 + len(name)) & 0xFF for i in range(size)) for name, size in CH_BLOCKS}
+        self.wifi = dict(WIFI_SETTINGS)
+
+    @staticmethod
+    def usrnet_first():
+        """The UsrNet settings blocks as the module comes (after a reset too)."""
+        return {cmd: name.encode().ljust(size, b"\0") for cmd, (name, size) in USRNET_BLOCKS.items()}
+
+    def usrnet_command(self, data):
+        """A UsrNet command: 0xFF, length, command, MAC (6), user (6), password (6), [block], sum."""
+        if len(data) < 22 or data[0] != 0xFF or sum(data[1:-1]) & 0xFF != data[-1]:
+            return None
+        cmd, credentials, block = data[2], data[9:21], data[21:-1]
+        result = lambda ok: bytes([0xFF, 0x01, cmd, ord("K" if ok else "P")])
+        if credentials != USRNET_LOGIN:
+            return result(False)
+        # GetParam, GetParamOther and GetParamMqtt read these blocks together.
+        reads = {0x03: (0x05, 0x06), 0x04: (0x21, 0x22, 0x23), 0x24: (0x25,)}
+        if cmd in reads:
+            return b"".join(self.usrnet[c] for c in reads[cmd])
+        if cmd in self.usrnet and len(block) == len(self.usrnet[cmd]):
+            self.usrnet[cmd] = bytes(block)
+            return result(True)
+        if cmd == 0x0B:
+            self.usrnet = self.usrnet_first()
+            return result(True)
+        return result(cmd == 0x02)
+
+    def ch_command(self, data):
+        """A CH9121 command: flag (16), command, MAC (6), local MAC (6), [length, arguments]."""
+        if len(data) < 29 or data[17:23] != bytes.fromhex(CH_MAC):
+            return None
+        head = CH_FLAG.ljust(16, b"\0")
+        if data[16] == 2:
+            return (head + bytes([0x82]) + data[17:29] + bytes([sum(s for _, s in CH_BLOCKS)])
+                    + b"".join(self.ch[name] for name, _ in CH_BLOCKS))
+        if data[16] == 1:
+            args, start = data[30:30 + data[29]], 0
+            for name, size in CH_BLOCKS:
+                self.ch[name] = bytes(args[start:start + size]).ljust(size, b"\0")
+                start += size
+            return head + bytes([0x81]) + data[17:29]
+        return None
+
+    def wifi_command(self, text):
+        """An AT command of the UsrWifi module: AT+NAME asks, AT+NAME=value sets."""
+        if text == "+ok":
+            return "+ok"
+        name, _, value = text[3:].partition("=")
+        if not text.startswith("AT+") or name not in self.wifi:
+            return "+ERR=-2"
+        if value:
+            self.wifi[name] = value
+            return "+ok"
+        return "+ok=" + self.wifi[name]
 
     def answer(self, port, data):
         """The reply to a datagram on port, or None."""
+        with self.lock:
+            return self.answer_locked(port, data)
+
+    def answer_locked(self, port, data):
         if port == 1500 and data == bytes([0xFF, 0x01, 0x01, 0x02]):
             # UsrNet: 0xFF, length 36, 0x01, then IP, MAC, firmware version, title (19 bytes)
             return (bytes([0xFF, 36, 0x01]) + self.ip + bytes.fromhex(USRNET_MAC)
@@ -238,6 +309,12 @@ class Modules:
             return ("%s,%s,%s" % (self.ip_text, WIFI_MAC, WIFI_INFO)).encode()
         if port == 48899 and any(code == 231 for _, code, _, _ in frames(bytearray(data))):
             return frame(BROADCAST, 231, 0, ("%s,%s,%s" % (self.ip_text, AD_MAC, AD_INFO)).encode())
+        if port == 1500:
+            return self.usrnet_command(data)
+        if port == 50000 and data[:15] == CH_FLAG:
+            return self.ch_command(data)
+        if port == 48899 and data[:1] in (b"A", b"+"):
+            return (self.wifi_command(data.decode("ascii", "replace").strip()) + "\r\n\r\n").encode()
         return None
 
 

@@ -1,6 +1,13 @@
 using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.IO;
+using System.Linq;
+using System.Threading;
+using BelleTo.Net;
+
+// The tests that start the stand-in share its ports, so they run one at a time.
+[assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
 
 namespace BelleTo.Tests
 {
@@ -26,6 +33,17 @@ namespace BelleTo.Tests
             });
             // The stand-in prints a line once it listens.
             proc.StandardOutput.ReadLine();
+        }
+
+        /// <summary>The stand-in's modules by TypeString, as NetBroadcast finds them.</summary>
+        public static Dictionary<string, NetParam> FindModules()
+        {
+            NetBroadcast search = new NetBroadcast();
+            search.Broadcast();
+            Thread.Sleep(1000);
+            Dictionary<string, NetParam> found = search.BctParamArray.ToDictionary(p => p.TypeString);
+            search.Close();
+            return found;
         }
 
         private static string Root()
