@@ -136,6 +136,8 @@ Public Class FormConnect
     End Sub
 
     Private Sub NetSearch(ByVal delayms As Integer)
+        ' Closing the dialog set the exit flag; a new search waits its whole time again.
+        mNetSearchExit = False
         Dim Thread As New System.Threading.Thread(AddressOf NetSearchDoWork)
         Thread.Start(delayms)
     End Sub
