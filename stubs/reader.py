@@ -48,6 +48,8 @@ WIFI_MAC, WIFI_INFO = "5E:45:A2:00:00:04", "AD-WIFI-01,1.0.1,2"
 # UsrNet settings blocks by the command that sets them: name and size
 USRNET_BLOCKS = {0x05: ("base", 64), 0x06: ("data", 64), 0x21: ("heart", 32), 0x22: ("httpd", 32),
                  0x23: ("httphead", 128), 0x25: ("mqtt", 224)}
+# GetParam, GetParamOther and GetParamMqtt read these blocks together.
+USRNET_READS = {0x03: (0x05, 0x06), 0x04: (0x21, 0x22, 0x23), 0x24: (0x25,)}
 USRNET_LOGIN = b"admin\0admin\0"
 CH_BLOCKS = (("hw", 74), ("port1", 65), ("port2", 65))
 WIFI_SETTINGS = {"WMODE": "AP", "UART": "57600,8,1,None,NFC", "NETP": "TCP,Server,49152,0.0.0.0",
@@ -250,10 +252,8 @@ class Modules:
         result = lambda ok: bytes([0xFF, 0x01, cmd, ord("K" if ok else "P")])
         if credentials != USRNET_LOGIN:
             return result(False)
-        # GetParam, GetParamOther and GetParamMqtt read these blocks together.
-        reads = {0x03: (0x05, 0x06), 0x04: (0x21, 0x22, 0x23), 0x24: (0x25,)}
-        if cmd in reads:
-            return b"".join(self.usrnet[c] for c in reads[cmd])
+        if cmd in USRNET_READS:
+            return b"".join(self.usrnet[c] for c in USRNET_READS[cmd])
         if cmd in self.usrnet and len(block) == len(self.usrnet[cmd]):
             self.usrnet[cmd] = bytes(block)
             return result(True)

@@ -31,8 +31,13 @@ namespace BelleTo.Tests
             lock (received) received.Clear();
             Assert.True(ADComm.InventoryTags());
             // Reports come first, then the frame that ends the inventory.
-            for (int i = 0; i < 50 && !received.ToList().Any(e => e.Protocol.Code == 0x20 && e.Protocol.Type == 0); i++) Thread.Sleep(20);
+            for (int i = 0; i < 50 && !Received(e => e.Protocol.Code == 0x20 && e.Protocol.Type == 0); i++) Thread.Sleep(20);
             lock (received) return received.Where(e => e.Protocol.Type == 5).Select(e => ADComm.RcpBase.ParsePacket(e.Protocol).EPC).ToList();
+        }
+
+        private bool Received(System.Func<ProtocolEventArgs, bool> match)
+        {
+            lock (received) return received.Any(match);
         }
 
         private ProtocolPacket LastReply(byte code)
