@@ -41,6 +41,7 @@ Public Class SerialUsbTests
         Click(dialog, "BtnOK")
         Assert.True(WaitFor(Function() Ui.Log(main).Contains("ERROR> ")), Ui.Log(main))
         Assert.Equal("Connect Device", Text(main, "BtnComm"))
+        ModalEnded(dialog)
         ClickLater(main, "BtnComm")
         Assert.NotNull(OpenForm(Of FormConnect)())
         Run(Sub() dialog.Close())

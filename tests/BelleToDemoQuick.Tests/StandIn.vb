@@ -45,10 +45,16 @@ Public Class Session
 
     Public Sub New(args As String)
         Reader = New StandIn(args)
-        Main = ShowMain()
-        ConnectNet(StandIn.Host, StandIn.Port)
-        ' The work parameters, read last on connect, enable the mode button.
-        WaitFor(Function() Find(Of Button)(Main, "BtnChangeWorkMode").Enabled)
+        Try
+            Main = ShowMain()
+            ConnectNet(StandIn.Host, StandIn.Port)
+            ' The work parameters, read last on connect, enable the mode button.
+            WaitFor(Function() Find(Of Button)(Main, "BtnChangeWorkMode").Enabled)
+        Catch
+            ' Using never gets a session that failed to start, so its stand-in stops here.
+            Reader.Dispose()
+            Throw
+        End Try
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -67,8 +67,19 @@ Public Module Ui
         Return found
     End Function
 
-    ''' <summary>Starts the program's main form; its connect dialog opens over it.</summary>
+    ''' <summary>
+    ''' Starts the program's main form; its connect dialog opens over it. What an earlier test left
+    ''' open goes first: a main form would answer the reader too, and the dialog can't be shown
+    ''' again until its ShowDialog has returned.
+    ''' </summary>
     Public Function ShowMain() As FormMain
+        For Each dialog As FormConnect In Run(Function() Application.OpenForms.OfType(Of FormConnect)().ToArray())
+            Run(Sub() If dialog.Visible Then dialog.Close())
+            ModalEnded(dialog)
+        Next
+        For Each f As FormMain In Run(Function() Application.OpenForms.OfType(Of FormMain)().ToArray())
+            Close(f)
+        Next
         Dim main As FormMain = Run(Function()
                                        Dim f As New FormMain()
                                        f.Show()
@@ -91,6 +102,15 @@ Public Module Ui
                 Find(Of TextBox)(dialog, "TxtRemotePort").Text = port.ToString()
             End Sub)
         Click(dialog, "BtnOK")
+    End Sub
+
+    ''' <summary>
+    ''' Waits until a closed dialog's ShowDialog has returned. Under Mono it may return a little
+    ''' after the dialog was closed from the test's thread, and showing the dialog again before
+    ''' that fails with "The form is already displayed as a modal dialog".
+    ''' </summary>
+    Public Sub ModalEnded(dialog As Form)
+        Assert.True(WaitFor(Function() Not dialog.Modal), "the dialog is still modal")
     End Sub
 
     Public Function Log(main As FormMain) As String
