@@ -310,14 +310,13 @@ namespace BelleTo.Demo.Quick
         {
             if (IsConnectedSio)
             {
+                // The flag is cleared before the frame is sent, so a reply handled at once counts.
+                RcpRecvFlag = false;
                 RcpBase.ShowBytePack(protocolPacket);
                 Send(protocolPacket.ToArray());
                 // Twenty polls of 20 ms give roughly 400 ms for a reply; the post-decrement runs
                 // the loop 21 times before giving up, so the wait is about 420 ms at most.
                 int times = 20;
-                // The flag is cleared after the frame is sent, so a reply handled before this line
-                // is overwritten and the wait then runs to its full limit.
-                RcpRecvFlag = false;
                 while (!RcpRecvFlag)
                 {
                     System.Threading.Thread.Sleep(20);

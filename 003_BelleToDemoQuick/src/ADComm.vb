@@ -302,13 +302,14 @@ Public Class ADComm
         ' link is down.
         Dim obj As Object
         If IsConnectedSio Then
+            ' RcpRecvFlag is set only by RcpBase_RxRspParsed. Any parsed reply ends the wait,
+            ' even one that does not answer this request. It is cleared before the frame is sent,
+            ' so a reply handled at once counts.
+            RcpRecvFlag = False
             RcpBase.ShowBytePack(protocolPacket)
             [Send](protocolPacket.ToArray())
 
             Dim n As Integer = 20
-            ' RcpRecvFlag is set only by RcpBase_RxRspParsed. Any parsed reply ends the wait,
-            ' even one that does not answer this request.
-            RcpRecvFlag = False
             While Not RcpRecvFlag
                 Thread.Sleep(20)
                 ' DoEvents keeps the form responsive during the wait. It can also run another
