@@ -11,6 +11,8 @@ namespace BelleTo.Sio
     public class SioCom : SioBase
     {
         private SerialPort port;
+        private readonly object gate = new object();
+        private volatile bool closing;
 
         public static string[] GetPortNames()
         {
@@ -22,25 +24,36 @@ namespace BelleTo.Sio
             SerialPort sp = new SerialPort(host, port, Parity.None, 8, StopBits.One) { ReadTimeout = 200 };
             sp.Open();
             this.port = sp;
+            closing = false;
             return sp.BaseStream;
         }
 
+        /// <summary>
+        /// The port's stream waits and reads on the descriptor's number, and once the port is closed
+        /// that number may already be another file's, such as a pipe opened just after. So Close
+        /// waits for the read in progress, and no read starts after it.
+        /// </summary>
         protected override int Read(Stream s, byte[] buffer)
         {
-            try
+            lock (gate)
             {
-                return s.Read(buffer, 0, buffer.Length);
-            }
-            catch (TimeoutException)
-            {
-                // The timeout lets the loop notice a closed port; an open port stays open.
-                return port.IsOpen ? -1 : 0;
+                if (closing) return 0;
+                try
+                {
+                    return s.Read(buffer, 0, buffer.Length);
+                }
+                catch (TimeoutException)
+                {
+                    // The timeout lets the loop notice a close.
+                    return -1;
+                }
             }
         }
 
         protected override void Close(Stream s)
         {
-            port.Close();
+            closing = true;
+            lock (gate) port.Close();
         }
     }
 }
