@@ -9,19 +9,33 @@ Imports System.Threading
 Public Module Ui
     Private ReadOnly Pump As Control = StartThread()
 
+    ''' <summary>
+    ''' Starts the UI thread. Now and then, at the first test of a run, the thread ended before its
+    ''' control was made, and the test waited for it forever; so the thread reports how its start
+    ''' ended, and one that did not start is started again.
+    ''' </summary>
     Private Function StartThread() As Control
-        Dim ctl As Control = Nothing
-        Dim ready As New ManualResetEvent(False)
-        Dim t As New Thread(Sub()
-                                ctl = New Control()
-                                ctl.CreateControl()
-                                ready.Set()
-                                Application.Run()
-                            End Sub) With {.IsBackground = True}
-        t.SetApartmentState(ApartmentState.STA)
-        t.Start()
-        ready.WaitOne()
-        Return ctl
+        For attempt As Integer = 1 To 3
+            Dim ctl As Control = Nothing
+            Dim failure As Exception = Nothing
+            Dim ready As New ManualResetEvent(False)
+            Dim t As New Thread(Sub()
+                                    Try
+                                        ctl = New Control()
+                                        ctl.CreateControl()
+                                    Catch ex As Exception
+                                        failure = ex
+                                    Finally
+                                        ready.Set()
+                                    End Try
+                                    If failure Is Nothing Then Application.Run()
+                                End Sub) With {.IsBackground = True}
+            t.SetApartmentState(ApartmentState.STA)
+            t.Start()
+            If ready.WaitOne(10000) AndAlso failure Is Nothing AndAlso ctl IsNot Nothing Then Return ctl
+            Console.Error.WriteLine("the UI thread did not start: " & If(failure Is Nothing, "no answer", failure.ToString()))
+        Next
+        Throw New InvalidOperationException("the UI thread did not start")
     End Function
 
     Public Function Run(Of T)(f As Func(Of T)) As T
