@@ -45,6 +45,8 @@ Public Class SerialUsbTests
         ClickLater(main, "BtnComm")
         Assert.NotNull(OpenForm(Of FormConnect)())
         Run(Sub() dialog.Close())
+        ' The next test's main form opens this dialog again.
+        ModalEnded(dialog)
         Close(main)
     End Sub
 
