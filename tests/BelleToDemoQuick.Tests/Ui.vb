@@ -12,30 +12,27 @@ Public Module Ui
     ''' <summary>
     ''' Starts the UI thread. Now and then, at the first test of a run, the thread ended before its
     ''' control was made, and the test waited for it forever; so the thread reports how its start
-    ''' ended, and one that did not start is started again.
+    ''' ended, and a start that failed fails the tests with its error.
     ''' </summary>
     Private Function StartThread() As Control
-        For attempt As Integer = 1 To 3
-            Dim ctl As Control = Nothing
-            Dim failure As Exception = Nothing
-            Dim ready As New ManualResetEvent(False)
-            Dim t As New Thread(Sub()
-                                    Try
-                                        ctl = New Control()
-                                        ctl.CreateControl()
-                                    Catch ex As Exception
-                                        failure = ex
-                                    Finally
-                                        ready.Set()
-                                    End Try
-                                    If failure Is Nothing Then Application.Run()
-                                End Sub) With {.IsBackground = True}
-            t.SetApartmentState(ApartmentState.STA)
-            t.Start()
-            If ready.WaitOne(10000) AndAlso failure Is Nothing AndAlso ctl IsNot Nothing Then Return ctl
-            Console.Error.WriteLine("the UI thread did not start: " & If(failure Is Nothing, "no answer", failure.ToString()))
-        Next
-        Throw New InvalidOperationException("the UI thread did not start")
+        Dim ctl As Control = Nothing
+        Dim failure As Exception = Nothing
+        Dim ready As New ManualResetEvent(False)
+        Dim t As New Thread(Sub()
+                                Try
+                                    ctl = New Control()
+                                    ctl.CreateControl()
+                                Catch ex As Exception
+                                    failure = ex
+                                Finally
+                                    ready.Set()
+                                End Try
+                                If failure Is Nothing Then Application.Run()
+                            End Sub) With {.IsBackground = True}
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        If ready.WaitOne(10000) AndAlso failure Is Nothing AndAlso ctl IsNot Nothing Then Return ctl
+        Throw New InvalidOperationException("the UI thread did not start", failure)
     End Function
 
     Public Function Run(Of T)(f As Func(Of T)) As T
