@@ -49,7 +49,7 @@ WIFI_MAC, WIFI_INFO = "5E:45:A2:00:00:04", "AD-WIFI-01,1.0.1,2"
 USRNET_BLOCKS = {0x05: ("base", 64), 0x06: ("data", 64), 0x21: ("heart", 32), 0x22: ("httpd", 32),
                  0x23: ("httphead", 128), 0x25: ("mqtt", 224)}
 # GetParam, GetParamOther and GetParamMqtt read these blocks together.
-USRNET_READS = {0x03: (0x05, 0x06), 0x04: (0x21, 0x22, 0x23), 0x24: (0x25,)}
+USRNET_READS = {0x03: (0x05, 0x06), 0x20: (0x21, 0x22, 0x23), 0x24: (0x25,)}
 USRNET_LOGIN = b"admin\0admin\0"
 CH_BLOCKS = (("hw", 74), ("port1", 65), ("port2", 65))
 WIFI_SETTINGS = {"WMODE": "AP", "UART": "57600,8,1,None,NFC", "NETP": "TCP,Server,49152,0.0.0.0",
@@ -260,7 +260,8 @@ class Modules:
         if cmd == 0x0B:
             self.usrnet = self.usrnet_first()
             return result(True)
-        return result(cmd == 0x02)
+        # 0x02 restarts and 0x04 saves.
+        return result(cmd in (0x02, 0x04))
 
     def ch_command(self, data):
         """A CH9121 command: flag (16), command, MAC (6), local MAC (6), [length, arguments]."""
@@ -312,7 +313,9 @@ class Modules:
         if port == 1500:
             return self.usrnet_command(data)
         if port == 50000 and data[:15] == CH_FLAG:
-            return self.ch_command(data)
+            # Its replies come in the commands' frame of 285 bytes.
+            reply = self.ch_command(data)
+            return reply and reply.ljust(285, b"\0")
         if port == 48899 and data[:1] in (b"A", b"+"):
             return (self.wifi_command(data.decode("ascii", "replace").strip()) + "\r\n\r\n").encode()
         return None

@@ -256,7 +256,8 @@ namespace BelleTo.Net
                 {
                     e.Param = param;
                     e.Status = NetState.DeviceOn;
-                    AddBctParam(param);
+                    // Each interface's client calls this on its own receive thread.
+                    lock (BctParamArray) AddBctParam(param);
                 }
             }
             NetEvent?.Invoke(sender, e);
@@ -303,7 +304,7 @@ namespace BelleTo.Net
                 NetUdpClientArray[i].Close();
             }
             NetUdpClientArray.Clear();
-            BctParamArray.Clear();
+            lock (BctParamArray) BctParamArray.Clear();
         }
 
         /// <summary>
@@ -343,7 +344,7 @@ namespace BelleTo.Net
             }
             // Earlier results are discarded before the new search, so the list only holds replies
             // to this round.
-            this.BctParamArray.Clear();
+            lock (BctParamArray) this.BctParamArray.Clear();
             for (int i = 0; i < NetUdpClientArray.Count; i++)
             {
                 NetUdpClientArray[i].Broadcast( UsrNet.NetDevParamUSearch.BroadcastPort, UsrNet.NetDevParamUSearch.BroadcastBytes());
@@ -1544,8 +1545,10 @@ namespace BelleTo.Net
                             }
                         }
                         // Sends happen only on this thread, at most one per 10 ms pass, so queued
-                        // datagrams go out with a delay.
+                        // datagrams go out with a delay. Send and Broadcast fill the queue on the
+                        // caller's thread, so it is used under its lock.
                         Thread.Sleep(10);
+                        lock (SendQueue)
                         if (SendQueue.Count > 0)
                         {                          
                             if (mServer != null)
@@ -1587,6 +1590,7 @@ namespace BelleTo.Net
             {
                 if (mServer != null)
                 {
+                    lock (SendQueue)
                     if (SendQueue.Count < 100)
                     {
                         SendQueue.Enqueue(new NetSendInfo(remoteipe, buf));
@@ -1628,6 +1632,7 @@ namespace BelleTo.Net
             _IsBroadcast = true;
             try
             {
+                lock (SendQueue)
                 if (SendQueue.Count < 100)     SendQueue.Enqueue(new NetSendInfo(remoteipe, buf));
             }
             catch (Exception ex)

@@ -28,7 +28,7 @@ namespace BelleTo.Tests
             {
                 NetParam module = StandIn.FindModules()["U"];
                 NetTranU tran = new NetTranU();
-                tran.Listen(Local(module), 0);
+                tran.Listen(0);
                 Assert.Equal(1, tran.GetParam(module, "admin", "admin"));
                 byte[] first = NetConvert.StructToBytes(tran.ParamUBase);
                 Assert.StartsWith("base", System.Text.Encoding.ASCII.GetString(first));
@@ -76,13 +76,16 @@ namespace BelleTo.Tests
             {
                 NetParam module = StandIn.FindModules()["H"];
                 NetTranCH tran = new NetTranCH();
-                tran.Listen(Local(module), 0);
+                tran.Listen(0);
                 Assert.Equal(1, tran.GetParam(module));
                 byte[] hw = Pattern(74, 5), port1 = Pattern(65, 6), port2 = Pattern(65, 7);
                 tran.ParamPub = NetConvert.BytesToStruct<NetDevParamCH_HW>(hw);
                 tran.ParamPort1 = NetConvert.BytesToStruct<NetDevParamCH_PORT>(port1);
                 tran.ParamPort = NetConvert.BytesToStruct<NetDevParamCH_PORT>(port2);
                 Assert.True(tran.SaveParam(module) > 0);
+                // The save's acknowledgement is no settings reply: what was set stays.
+                Thread.Sleep(300);
+                Assert.Equal(hw, NetConvert.StructToBytes(tran.ParamPub));
                 tran.ParamPub = new NetDevParamCH_HW();
                 Assert.Equal(1, tran.GetParam(module));
                 Assert.Equal(hw, NetConvert.StructToBytes(tran.ParamPub));
@@ -115,7 +118,7 @@ namespace BelleTo.Tests
             {
                 NetParam module = StandIn.FindModules()["W"];
                 NetTranW tran = new NetTranW();
-                tran.Listen(Local(module), 0);
+                tran.Listen(0);
                 Assert.True(tran.ReConfig(module));
                 string reply = null;
                 Assert.True(tran.SendAndWaitRecv(module, ref reply, "AT+WMODE", 2000));

@@ -34,9 +34,9 @@ namespace BelleTo.Net.CH9121
         {
             NetParam bctparam = iBctParam;
             bctparam.IsBoardCasted = false;
-            // A reply is taken when the tag is in the first 16 bytes or the command byte at offset
+            // A reply is taken when the tag is in the first 16 bytes and the command byte at offset
             // 16 is the search acknowledgement.
-            if (dat.Length > 29 && (Encoding.Default.GetString(dat, 0, 16).Contains("CH9121_CFG_FLAG") || dat[16] == 0x84))
+            if (dat.Length > 29 && (Encoding.Default.GetString(dat, 0, 16).Contains("CH9121_CFG_FLAG") && dat[16] == 0x84))
             {
                 // The byte at 29 gives the length of the block that follows: 4 bytes of IP and
                 // then the name; the version byte comes right after the block.
@@ -194,7 +194,7 @@ namespace BelleTo.Net.CH9121
             {
                 // Replies too short to hold the second port block at offset 169 are ignored.
                 if (e.Datagram.Length < 169 + Marshal.SizeOf(ParamPort)) return;
-                if (Encoding.Default.GetString(e.Datagram, 0, 16).Contains("CH9121_CFG_FLAG") || e.Datagram[16] == 0x82)
+                if (Encoding.Default.GetString(e.Datagram, 0, 16).Contains("CH9121_CFG_FLAG") && e.Datagram[16] == 0x82)
                 {
                     Console.WriteLine("recv GetParam: " + NetConvert.ByteArrayToHexString(e.Datagram));
                     // Hardware settings start at 30, the first port at 104 and the second at 169,
@@ -211,7 +211,7 @@ namespace BelleTo.Net.CH9121
         /// </summary>
         public void Listen(int port)
         {
-            Listen("127.0.0.1", port);
+            Listen("0.0.0.0", port);
         }
         /// <summary>
         /// Listen

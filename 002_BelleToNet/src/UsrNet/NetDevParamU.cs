@@ -210,7 +210,7 @@ namespace BelleTo.Net.UsrNet
         /// </summary>
         public void Listen(int port)
         {
-            Listen("127.0.0.1", port);
+            Listen("0.0.0.0", port);
         }
         /// <summary>
         /// Listen
@@ -273,7 +273,7 @@ namespace BelleTo.Net.UsrNet
         {
             if (param.MAC.Length == 0) return 3;
             ParamUPwd = new NetDevParamUPassword(param.MAC, user, pwd);
-            List<byte> SendDat = new List<byte> { 0xFF, (byte)(ParamUPwd.Length + 1), 0x04 };
+            List<byte> SendDat = new List<byte> { 0xFF, (byte)(ParamUPwd.Length + 1), 0x20 };
             SendDat.AddRange(ParamUPwd.ToArray());
             SendDat.Add((byte)NetConvert.XAND(SendDat, 1, SendDat.Count - 1));
             Console.WriteLine("send GetParam: " + NetConvert.ByteArrayToHexString(SendDat.ToArray()));
@@ -361,7 +361,7 @@ namespace BelleTo.Net.UsrNet
         public int SaveParam(NetParam param)
         {
             if (param.MAC.Length == 0) return 3;
-            // Uses the same command byte as GetParamOther, so the reply is read the same way.
+            // The module answers a save with a short accepted or refused reply.
             List<byte> SendDat = new List<byte> { 0xFF, (byte)(ParamUPwd.Length + 1), 0x04 };
             SendDat.AddRange(ParamUPwd.ToArray());
             SendDat.Add((byte)NetConvert.XAND(SendDat, 1, SendDat.Count - 1));

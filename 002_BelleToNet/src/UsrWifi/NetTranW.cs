@@ -34,7 +34,7 @@ namespace BelleTo.Net.UsrWifi
 
         public void Listen(int port)
         {
-            Listen("127.0.0.1", port);
+            Listen("0.0.0.0", port);
         }
 
         public void Listen(string ip, int port)
@@ -97,13 +97,13 @@ namespace BelleTo.Net.UsrWifi
                 if (delay >= DelayTime / 10) return false ;
             };
             IsReceived = 0;
+            delay = 0;
             m_UdpCli.Send(param.RemoteIPE, System.Text.Encoding.Default.GetBytes("+ok"));
             while (IsReceived == 0)
             {
                 System.Threading.Thread.Sleep(10);
                 delay++;
-                // delay keeps counting from the first wait and this bound is half the first, so if
-                // the first wait already used up to 200 polls the second wait ends at once.
+                // The second wait counts afresh and is half as long as the first.
                 if (delay >= DelayTime / 20) return false;
             };
             return true;
