@@ -84,29 +84,33 @@ Public Class FormConnect
 
     Private Sub NetBroadcast_NetEvent(ByVal sender As Object, ByVal e As BelleTo.Net.NetEventArgs)
         ' NetEvent may be raised off the UI thread, so Invoke moves the work onto the form's
-        ' thread, where the combo box and button may be touched.
-        Me.Invoke(New MethodInvoker(Sub()
-                                        Try
-                                            If e.Status = Net.NetState.DeviceOn Then
-                                                Dim Param As Net.NetParam = CType(e.Param, Net.NetParam)
-                                                If Param Is Nothing Then Exit Sub
-                                                '更新下拉列表
-                                                If True Then
-                                                    ' A device that answers more than once is listed
-                                                    ' only once.
-                                                    If Not CmbRemoteIP.Items.Contains(Param.IP) Then CmbRemoteIP.Items.Add(Param.IP)
-                                                    ' Only the first reply is auto-selected, so later
-                                                    ' replies don't replace an address already chosen.
-                                                    If CmbRemoteIP.Items.Count > 0 And CmbRemoteIP.SelectedIndex < 0 Then CmbRemoteIP.SelectedIndex = 0
+        ' thread, where the combo box and button may be touched. Once the dialog has closed, its
+        ' window is gone and Invoke throws: a reply that comes after that is dropped.
+        Try
+            Me.Invoke(New MethodInvoker(Sub()
+                                            Try
+                                                If e.Status = Net.NetState.DeviceOn Then
+                                                    Dim Param As Net.NetParam = CType(e.Param, Net.NetParam)
+                                                    If Param Is Nothing Then Exit Sub
+                                                    '更新下拉列表
+                                                    If True Then
+                                                        ' A device that answers more than once is listed
+                                                        ' only once.
+                                                        If Not CmbRemoteIP.Items.Contains(Param.IP) Then CmbRemoteIP.Items.Add(Param.IP)
+                                                        ' Only the first reply is auto-selected, so later
+                                                        ' replies don't replace an address already chosen.
+                                                        If CmbRemoteIP.Items.Count > 0 And CmbRemoteIP.SelectedIndex < 0 Then CmbRemoteIP.SelectedIndex = 0
+                                                    End If
+                                                ElseIf e.Status = Net.NetState.SearchStart Then
+                                                    BtnNetReflash.Enabled = False
+                                                ElseIf e.Status = Net.NetState.Ready Or e.Status = Net.NetState.Closed Or e.Status = Net.NetState.ErrorOccurred Then
+                                                    BtnNetReflash.Enabled = True
                                                 End If
-                                            ElseIf e.Status = Net.NetState.SearchStart Then
-                                                BtnNetReflash.Enabled = False
-                                            ElseIf e.Status = Net.NetState.Ready Or e.Status = Net.NetState.Closed Or e.Status = Net.NetState.ErrorOccurred Then
-                                                BtnNetReflash.Enabled = True
-                                            End If
-                                        Catch ex As Exception
-                                        End Try
-                                    End Sub))
+                                            Catch ex As Exception
+                                            End Try
+                                        End Sub))
+        Catch ex As InvalidOperationException
+        End Try
     End Sub
 
     Private Sub NetSearchDoWork(ByVal obj As Object)

@@ -276,7 +276,7 @@ Public Class FormMain
         selectAction = 0
         Dim tosearch() As Byte = Net.NetConvert.HexStringToByteArray(TxtSelectTag.Text)
         ' An empty EPC sends nothing.
-        If (tosearch Is Nothing Or tosearch.Length = 0) Then
+        If (tosearch Is Nothing OrElse tosearch.Length = 0) Then
             Return
         Else
             ADComm.SelectMatchEpc(tosearch)
