@@ -126,7 +126,7 @@ namespace BelleTo.Demo.Quick
             {
                 switch ((StatusType)e.Status)
                 {
-                    case StatusType.Msg:
+                    case StatusType.Connected:
                         try
                         {
                             // The parsed value is not used; a Msg that is not a number is silently
@@ -137,11 +137,11 @@ namespace BelleTo.Demo.Quick
                         {
                         }
                         break;
-                    case StatusType.FinishSend:
+                    case StatusType.ConnectFailed:
                         break;
-                    case StatusType.BeginOpen:
+                    case StatusType.Disconnected:
                         break;
-                    case StatusType.FinishOpen:
+                    case StatusType.DisconnectFailed:
                         break;
                 }
                 // Id 0 marks status events for subscribers, to tell them apart from received data.

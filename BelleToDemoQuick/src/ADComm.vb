@@ -112,18 +112,18 @@ Public Class ADComm
     Protected Shared Sub SioBase_OnStatus(ByVal sender As Object, ByVal e As StatusEventArgs)
         Try
             Select Case e.Status
-                Case 2
+                Case StatusType.Connected
                     Dim iRcvError As Integer
                     Try
                         iRcvError = Convert.ToInt32(e.Msg)
                     Catch
                     End Try
                     Exit Select
-                Case 3
+                Case StatusType.ConnectFailed
                     Exit Select
-                Case 4
+                Case StatusType.Disconnected
                     Exit Select
-                Case 5
+                Case StatusType.DisconnectFailed
                     Exit Select
             End Select
 

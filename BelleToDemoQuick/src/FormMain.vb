@@ -40,7 +40,7 @@ Public Class FormMain
             Me.Invoke(New MethodInvoker(Sub()
                                             Dim value As Integer
                                             Select Case e.Status
-                                                Case 2 'Connected OK
+                                                Case Sio.StatusType.Connected
                                                     Try
                                                         value = Convert.ToInt32(e.Msg)
                                                     Catch
@@ -51,11 +51,11 @@ Public Class FormMain
                                                     ' handled in ParseRsp.
                                                     ADComm.GetBaseInformation()
                                                     ADComm.GetBaseParams()
-                                                Case 3 'Connected Failed
+                                                Case Sio.StatusType.ConnectFailed
                                                     ADComm.AppendTrace("ERROR> " & e.Msg & "(" & sender.ToString & ")", Me.RtxtRes)
-                                                Case 4 'DisConnect OK
+                                                Case Sio.StatusType.Disconnected
                                                     ADComm.AppendTrace("DISCONNECT OK> " & e.Msg & "(" & sender.ToString & ")", Me.RtxtRes)
-                                                Case 5 'DisConnect Failed
+                                                Case Sio.StatusType.DisconnectFailed
                                                     ADComm.AppendTrace("ERROR> " & e.Msg & "(" & sender.ToString & ")", Me.RtxtRes)
                                             End Select
                                         End Sub))

@@ -4,6 +4,7 @@ using System.Threading;
 using BelleTo.Demo.Quick;
 using BelleTo.Net;
 using BelleTo.Rcp;
+using BelleTo.Sio;
 using Xunit;
 
 namespace BelleTo.Tests
@@ -52,7 +53,7 @@ namespace BelleTo.Tests
             {
                 Connect();
                 Assert.True(ADComm.IsConnectedSio);
-                Assert.Contains(2, statuses); // connected
+                Assert.Contains((int)StatusType.Connected, statuses);
 
                 Assert.True(ADComm.GetBaseInformation());
                 Assert.True(ADComm.IsConnectedDevice && ADComm.IsGetInfomation);
@@ -74,7 +75,7 @@ namespace BelleTo.Tests
 
                 ADComm.DisConnectSio();
                 Assert.False(ADComm.IsConnectedSio);
-                Assert.Contains(4, statuses); // disconnected
+                Assert.Contains((int)StatusType.Disconnected, statuses);
             }
         }
 

@@ -5,15 +5,14 @@ using System.Threading;
 namespace BelleTo.Sio
 {
     /// <summary>
-    /// Status codes of a link: 2 connected, 3 connect failed, 4 disconnected, 5 disconnect failed.
-    /// ADComm.cs names them by these members, in the order ADComm.vb lists the same codes.
+    /// Status codes of a link, as StatusEventArgs.Status carries them.
     /// </summary>
     public enum StatusType
     {
-        Msg = 2,
-        FinishSend = 3,
-        BeginOpen = 4,
-        FinishOpen = 5,
+        Connected = 2,
+        ConnectFailed = 3,
+        Disconnected = 4,
+        DisconnectFailed = 5,
     }
 
     public delegate void StatusEventHandler(object sender, StatusEventArgs e);
@@ -80,8 +79,8 @@ namespace BelleTo.Sio
         }
 
         /// <summary>
-        /// Opens the link. Status 2 is raised once bConnected is set and the receive thread runs,
-        /// so a handler may send at once; a failure raises 3 and returns false.
+        /// Opens the link. Connected is raised once bConnected is set and the receive thread runs,
+        /// so a handler may send at once; a failure raises ConnectFailed and returns false.
         /// </summary>
         public bool Connect(string host, int port)
         {
@@ -93,7 +92,7 @@ namespace BelleTo.Sio
             }
             catch (Exception ex)
             {
-                RaiseStatus(3, ex.Message);
+                RaiseStatus(StatusType.ConnectFailed, ex.Message);
                 return false;
             }
             lock (sync)
@@ -103,7 +102,7 @@ namespace BelleTo.Sio
             }
             // A background thread does not keep the program alive once its window is closed.
             new Thread(() => ReceiveLoop(s)) { IsBackground = true, Name = GetType().Name + " receive" }.Start();
-            RaiseStatus(2, host + ":" + port);
+            RaiseStatus(StatusType.Connected, host + ":" + port);
             return true;
         }
 
@@ -157,7 +156,7 @@ namespace BelleTo.Sio
             Drop(s, "closed by the device");
         }
 
-        /// <summary>Closes s if it is still the open link, and raises 4, or 5 when closing fails.</summary>
+        /// <summary>Closes s if it is still the open link, and raises Disconnected, or DisconnectFailed when closing fails.</summary>
         private void Drop(Stream s, string msg)
         {
             lock (sync)
@@ -172,15 +171,15 @@ namespace BelleTo.Sio
             }
             catch (Exception ex)
             {
-                RaiseStatus(5, ex.Message);
+                RaiseStatus(StatusType.DisconnectFailed, ex.Message);
                 return;
             }
-            RaiseStatus(4, msg);
+            RaiseStatus(StatusType.Disconnected, msg);
         }
 
-        private void RaiseStatus(int status, string msg)
+        private void RaiseStatus(StatusType status, string msg)
         {
-            OnStatus?.Invoke(this, new StatusEventArgs(status, msg));
+            OnStatus?.Invoke(this, new StatusEventArgs((int)status, msg));
         }
     }
 }
