@@ -118,13 +118,9 @@ Public Class ADComm
                         iRcvError = Convert.ToInt32(e.Msg)
                     Catch
                     End Try
-                    Exit Select
                 Case StatusType.ConnectFailed
-                    Exit Select
                 Case StatusType.Disconnected
-                    Exit Select
                 Case StatusType.DisconnectFailed
-                    Exit Select
             End Select
 
             ' Any exception, including one from an OnStatus subscriber, is swallowed here and
@@ -164,15 +160,10 @@ Public Class ADComm
         Select Case CommType
             Case 0
                 SioBase = New SioUsb()
-                Exit Select
             Case 1
                 SioBase = New SioNet()
-                Exit Select
             Case 2
                 SioBase = New SioCom()
-                Exit Select
-            Case Else
-                Exit Select
         End Select
         LoadSioEvent()
         ' Resets the reply and device flags so state from the earlier link is not carried
@@ -207,13 +198,13 @@ Public Class ADComm
     ''' </summary>
     ''' <param name="bytes">data</param>
     ''' <returns></returns>
-    Public Shared Function [Send](ByVal bytes() As Byte) As Boolean
+    Public Shared Function Send(ByVal bytes() As Byte) As Boolean
         ' Returns False without touching SioBase when there is no link.
         If Not IsConnectedSio Then
             Return False
         End If
 
-        Return SioBase.[Send](bytes)
+        Return SioBase.Send(bytes)
     End Function
 #End Region
 
@@ -285,7 +276,6 @@ Public Class ADComm
                 If e.Protocol.Length > 30 And cmd = &H0 Then
                     IsGetInfomation = True
                 End If
-                Exit Select
         End Select
         RaiseEvent RxRspParsed(sender, e)
     End Sub
@@ -296,18 +286,16 @@ Public Class ADComm
     ''' </summary>
     ''' <param name="protocolPacket">the instance of request protocol packet</param>
     ''' <returns>whether a response protocol packet was received</returns>
-    Public Shared Function SendProtocol(ByVal protocolPacket As ProtocolPacket) As Object
+    Public Shared Function SendProtocol(ByVal protocolPacket As ProtocolPacket) As Boolean
         ' Waits at most 20 polls of 20 ms, about 400 ms, for any parsed reply, then returns
-        ' the flag boxed as Boolean. Callers unbox it with CBool, and it is False when the
-        ' link is down.
-        Dim obj As Object
+        ' the flag. It is False when the link is down.
         If IsConnectedSio Then
             ' RcpRecvFlag is set only by RcpBase_RxRspParsed. Any parsed reply ends the wait,
             ' even one that does not answer this request. It is cleared before the frame is sent,
             ' so a reply handled at once counts.
             RcpRecvFlag = False
             RcpBase.ShowBytePack(protocolPacket)
-            [Send](protocolPacket.ToArray())
+            Send(protocolPacket.ToArray())
 
             Dim n As Integer = 20
             While Not RcpRecvFlag
@@ -320,8 +308,7 @@ Public Class ADComm
                     Exit While
                 End If
             End While
-            obj = RcpRecvFlag
-            Return obj
+            Return RcpRecvFlag
         End If
 
         Return False
@@ -333,7 +320,7 @@ Public Class ADComm
     Public Shared Function GetBaseInformation() As Boolean
         ' Unlike the other commands, this packet is built without RcpBase.Address.
         Dim protocol As New ProtocolPacket(&H82, &H32)
-        Return CBool(SendProtocol(protocol))
+        Return SendProtocol(protocol)
     End Function
     ''' <summary>
     ''' 设备获取基本参数
@@ -341,7 +328,7 @@ Public Class ADComm
     ''' <returns></returns>
     Public Shared Function GetBaseParams() As Boolean
         Dim protocol As New ProtocolPacket(RcpBase.Address, &H81, &H32)
-        Return CBool(SendProtocol(protocol))
+        Return SendProtocol(protocol)
     End Function
     ''' <summary>
     ''' 设置基本参数
@@ -350,7 +337,7 @@ Public Class ADComm
     ''' <returns></returns>
     Public Shared Function SetBaseParams(ByVal bytes() As Byte) As Boolean
         Dim protocol As New ProtocolPacket(RcpBase.Address, &H81, &H31, bytes)
-        Return CBool(SendProtocol(protocol))
+        Return SendProtocol(protocol)
     End Function
     ''' <summary>
     ''' 开始点名
@@ -358,7 +345,7 @@ Public Class ADComm
     ''' <returns></returns>
     Public Shared Function InventoryTags() As Boolean
         Dim protocol As New ProtocolPacket(RcpBase.Address, &H20, &H0)
-        Return CBool(SendProtocol(protocol))
+        Return SendProtocol(protocol)
     End Function
     ''' <summary>
     ''' 卡片过滤(按EPC)
@@ -386,7 +373,7 @@ Public Class ADComm
         Param.AddRange(epcBytes)
 
         Dim protocol As New ProtocolPacket(RcpBase.Address, &H2D, &H0, Param.ToArray())
-        Return CBool(SendProtocol(protocol))
+        Return SendProtocol(protocol)
     End Function
     ''' <summary>
     ''' 解除选择（解除卡片过滤）
@@ -395,15 +382,15 @@ Public Class ADComm
     Public Shared Function UnSelectMatchEpc() As Boolean
         Dim param As New List(Of Byte)()
         If (RcpBase.Mode.Equals("I"c)) Then
-            param.Add(CByte(&H0)) 'ISO18000-6C
+            param.Add(&H0) 'ISO18000-6C
         Else
-            param.Add(CByte(&H2)) 'ISO18000-6B
+            param.Add(&H2) 'ISO18000-6B
         End If
         ' A length of 0 with no EPC bytes clears the filter set by SelectMatchEpc.
-        param.Add(CByte(0))
+        param.Add(0)
 
         Dim protocol As New ProtocolPacket(RcpBase.Address, &H2D, &H0, param.ToArray())
-        Return CBool(SendProtocol(protocol))
+        Return SendProtocol(protocol)
     End Function
     ''' <summary>
     ''' 工作方式设置
@@ -414,12 +401,12 @@ Public Class ADComm
         Dim param As New List(Of Byte)()
         ' A single byte: 1 starts continuous reading and 0 stops it.
         If isStart Then
-            param.Add(CByte(1))
+            param.Add(1)
         Else
-            param.Add(CByte(0))
+            param.Add(0)
         End If
         Dim protocol As New ProtocolPacket(RcpBase.Address, &H34, &H0, param.ToArray())
-        Return CBool(SendProtocol(protocol))
+        Return SendProtocol(protocol)
     End Function
     ''' <summary>
     ''' 获取功率
@@ -427,7 +414,7 @@ Public Class ADComm
     ''' <returns></returns>
     Public Shared Function GetPower() As Boolean
         Dim protocol As New ProtocolPacket(RcpBase.Address, &H50, &H0)
-        Return CBool(SendProtocol(protocol))
+        Return SendProtocol(protocol)
     End Function
     ''' <summary>
     ''' 设置功率
@@ -439,7 +426,7 @@ Public Class ADComm
         param.Add(power)
 
         Dim protocol As New ProtocolPacket(RcpBase.Address, &H51, &H0, param.ToArray())
-        Return CBool(SendProtocol(protocol))
+        Return SendProtocol(protocol)
     End Function
 #End Region
 End Class
