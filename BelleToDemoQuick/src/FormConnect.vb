@@ -69,8 +69,7 @@ Public Class FormConnect
         If CmbUsbName.SelectedIndex < 0 Then Exit Sub
         ' Items are dictionary entries bound through the BindingSource: Key is the shown name,
         ' Value the device path.
-        Dim Temp As KeyValuePair(Of String, String) = CType(CmbUsbName.SelectedItem, KeyValuePair(Of String, String))
-        TxtUsbPath.Text = Temp.Value.ToString
+        TxtUsbPath.Text = CType(CmbUsbName.SelectedItem, KeyValuePair(Of String, String)).Value
     End Sub
 
     Private Sub BtnUsbReflash_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles BtnUsbReflash.Click
@@ -93,14 +92,12 @@ Public Class FormConnect
                                                     Dim Param As Net.NetParam = CType(e.Param, Net.NetParam)
                                                     If Param Is Nothing Then Exit Sub
                                                     '更新下拉列表
-                                                    If True Then
-                                                        ' A device that answers more than once is listed
-                                                        ' only once.
-                                                        If Not CmbRemoteIP.Items.Contains(Param.IP) Then CmbRemoteIP.Items.Add(Param.IP)
-                                                        ' Only the first reply is auto-selected, so later
-                                                        ' replies don't replace an address already chosen.
-                                                        If CmbRemoteIP.Items.Count > 0 And CmbRemoteIP.SelectedIndex < 0 Then CmbRemoteIP.SelectedIndex = 0
-                                                    End If
+                                                    ' A device that answers more than once is listed
+                                                    ' only once.
+                                                    If Not CmbRemoteIP.Items.Contains(Param.IP) Then CmbRemoteIP.Items.Add(Param.IP)
+                                                    ' Only the first reply is auto-selected, so later
+                                                    ' replies don't replace an address already chosen.
+                                                    If CmbRemoteIP.Items.Count > 0 And CmbRemoteIP.SelectedIndex < 0 Then CmbRemoteIP.SelectedIndex = 0
                                                 ElseIf e.Status = Net.NetState.SearchStart Then
                                                     BtnNetReflash.Enabled = False
                                                 ElseIf e.Status = Net.NetState.Ready Or e.Status = Net.NetState.Closed Or e.Status = Net.NetState.ErrorOccurred Then
@@ -116,7 +113,6 @@ Public Class FormConnect
     Private Sub NetSearchDoWork(ByVal obj As Object)
         Dim Netcom As New Net.NetBroadcast
         AddHandler Netcom.NetEvent, AddressOf NetBroadcast_NetEvent
-        Dim Time As Date = Date.Now
         Try
             Netcom.Broadcast()
             Dim DelayMS As Integer = CInt(obj)

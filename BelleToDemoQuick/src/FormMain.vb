@@ -208,7 +208,7 @@ Public Class FormMain
         If TxtSelectTag.ReadOnly Then
             Return
         Else
-            TxtSelectTag.Text = LbxEpcList.Text.ToString
+            TxtSelectTag.Text = LbxEpcList.Text
         End If
     End Sub
 
