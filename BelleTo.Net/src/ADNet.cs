@@ -1026,18 +1026,18 @@ namespace BelleTo.Net
         public static bool PortIsAvailable(int port)
         {
             // The result is true when the port is absent from the in-use list, meaning it is free.
-            bool portused = true;
+            bool available = true;
             System.Collections.IList all = NetConvert.PortIsUsed();
             foreach (int tmpport in all)
             {
                 if (tmpport == port)
                 {
-                    portused = false;
+                    available = false;
                     break;
                 }
 
             }
-            return portused;
+            return available;
         }
 
         /// <summary>
@@ -1054,7 +1054,6 @@ namespace BelleTo.Net
             // never returned, and -1 means nothing was found. Each candidate re-reads the system
             // tables through PortIsAvailable.
             int start = startPort < minport ? minport : startPort;
-            System.Collections.IList all = NetConvert.PortIsUsed();
             for (int i = start; i < maxport; i++)
             {
                 if (NetConvert.PortIsAvailable(i))
@@ -1501,11 +1500,6 @@ namespace BelleTo.Net
             // The receive thread sees _exit on its next pass and returns. Close does not wait for
             // the thread to end.
             _exit = true;
-            int i = 0;
-            while (i < 10)
-            {              
-                i++;
-            }
             mThread = null;
             if(mServer!=null) mServer.Close();
             mServer = null;
@@ -1695,14 +1689,13 @@ namespace BelleTo.Net.UsrWifi
         /// <summary>
         /// Inputs the data.
         /// </summary>
-        /// <param name="iBctParam">The i bct parameter.</param>
+        /// <param name="param">The parameter.</param>
         /// <param name="dat">The dat.</param>
         /// <returns>CBctParam.</returns>
-        public static NetParam InputData(NetParam iBctParam, byte[] dat)
+        public static NetParam InputData(NetParam param, byte[] dat)
         {
-            // param is the same object as iBctParam, so the Type change below also shows on the
-            // caller's instance even when the method returns early.
-            NetParam param = iBctParam;
+            // param is the caller's instance, so the Type change below shows there even when the
+            // method returns early.
             param.IsBoardCasted = false;
             string datastr = Encoding.Default.GetString(dat, 0, dat.Length);
             // The reply is expected as comma-separated IP, MAC, DEV, VER, REV.
@@ -1716,12 +1709,12 @@ namespace BelleTo.Net.UsrWifi
                 }
                 else
                 {
-                    return iBctParam;
+                    return param;
                 }
             }
             catch
             {
-                return iBctParam;
+                return param;
             }
             if (arrs.Length >= 1) param.IP = arrs[0];
             // Colons are removed and letters upper-cased, so "ac:cf:23" becomes "ACCF23". This is

@@ -23,10 +23,9 @@ namespace BelleTo.Net.AD8285
         /// <summary>
         /// InputData
         /// </summary>
-        public static NetParam InputData(NetParam iBctParam, byte[] dat)
+        public static NetParam InputData(NetParam param, byte[] dat)
         {
-            NetParam bctparam = iBctParam;
-            bctparam.IsBoardCasted = false;
+            param.IsBoardCasted = false;
             // A reply has the marker 231 at offset 3 and 0 at offset 4, and offset 5 holds the
             // length of the text that starts at 6; the check makes sure all of that text is inside
             // the packet.
@@ -35,15 +34,15 @@ namespace BelleTo.Net.AD8285
                 // The text is comma-separated as IP, MAC, model and version; missing trailing
                 // fields keep their old values.
                 string[] ping = Encoding.Default.GetString(dat, 6, dat[5]).Split(',');
-                if (ping.Length > 0) bctparam.IP = ping[0];
-                if (ping.Length > 1) bctparam.MAC = ping[1].Replace(":","").ToUpper();
-                if (ping.Length > 2) bctparam.DEV = ping[2];
-                if (ping.Length > 3) bctparam.VER = ping[3];
-                bctparam.IsBoardCasted = true;
-                bctparam.Type = BctType.AD_WIFI;
-                return bctparam;
+                if (ping.Length > 0) param.IP = ping[0];
+                if (ping.Length > 1) param.MAC = ping[1].Replace(":","").ToUpper();
+                if (ping.Length > 2) param.DEV = ping[2];
+                if (ping.Length > 3) param.VER = ping[3];
+                param.IsBoardCasted = true;
+                param.Type = BctType.AD_WIFI;
+                return param;
             }
-            return iBctParam;
+            return param;
         }
     }
 }

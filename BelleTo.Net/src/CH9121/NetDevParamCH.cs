@@ -24,40 +24,38 @@ namespace BelleTo.Net.CH9121
         public static byte[] BroadcastBytes()
         {
             // A search is sent with no MAC addresses and no argument block.
-            byte[] sendDataPkt = NetDevCommCH.BuildCmdPacketByte("CH9121_CFG_FLAG", NetDevCommCH.CMD_SEARCH, null, null, null);
-            return sendDataPkt;
+            return NetDevCommCH.BuildCmdPacketByte(NetDevCommCH.CH9121_CFG_FLAG, NetDevCommCH.CMD_SEARCH, null, null, null);
         }
         /// <summary>
         /// InputData
         /// </summary>
-        public static NetParam InputData(NetParam iBctParam, byte[] dat)
+        public static NetParam InputData(NetParam param, byte[] dat)
         {
-            NetParam bctparam = iBctParam;
-            bctparam.IsBoardCasted = false;
+            param.IsBoardCasted = false;
             // A reply is taken when the tag is in the first 16 bytes and the command byte at offset
             // 16 is the search acknowledgement.
-            if (dat.Length > 29 && (Encoding.Default.GetString(dat, 0, 16).Contains("CH9121_CFG_FLAG") && dat[16] == 0x84))
+            if (dat.Length > 29 && (Encoding.Default.GetString(dat, 0, 16).Contains(NetDevCommCH.CH9121_CFG_FLAG) && dat[16] == NetDevCommCH.ACK_SEARCH))
             {
                 // The byte at 29 gives the length of the block that follows: 4 bytes of IP and
                 // then the name; the version byte comes right after the block.
                 int stlen = dat[29];
                 // Requires room for the IP and for the version byte at 30 + stlen, so a short or
                 // cut-off reply is ignored.
-                if (stlen < 4 || 30 + stlen >= dat.Length) return iBctParam;
-                bctparam.MAC = NetConvert.ByteArrayToHexString(dat, 17, 6);
-                bctparam.IP = NetConvert.BytesToIP(dat, 30, false);
-                bctparam.DEV = Encoding.Default.GetString(dat, 34, stlen - 4);
-                if (bctparam.DEV.Contains("CH912"))
+                if (stlen < 4 || 30 + stlen >= dat.Length) return param;
+                param.MAC = NetConvert.ByteArrayToHexString(dat, 17, 6);
+                param.IP = NetConvert.BytesToIP(dat, 30, false);
+                param.DEV = Encoding.Default.GetString(dat, 34, stlen - 4);
+                if (param.DEV.Contains("CH912"))
                 {
-                    bctparam.DEV ="AD-NCH";
+                    param.DEV ="AD-NCH";
                 }
                 // Only the minor part of the version is sent, so a byte of 5 is shown as "1.5".
-                bctparam.VER = "1." + dat[30+stlen].ToString();
-                bctparam.IsBoardCasted = true;
-                bctparam.Type = BctType.CH_NET9121;
-                return bctparam;
+                param.VER = "1." + dat[30+stlen].ToString();
+                param.IsBoardCasted = true;
+                param.Type = BctType.CH_NET9121;
+                return param;
             }
-            return iBctParam;
+            return param;
         }
     }
 
@@ -100,7 +98,7 @@ namespace BelleTo.Net.CH9121
             }
             for (; i < 16; i++)
             {
-                dataToSend.Add((byte)0);
+                dataToSend.Add(0);
             }
             dataToSend.Add(cmd);
             i = 0;
@@ -117,7 +115,7 @@ namespace BelleTo.Net.CH9121
             }
             for (; i < 6; i++)
             {
-                dataToSend.Add((byte)0);
+                dataToSend.Add(0);
             }
             i = 0;
             if (localmac != null)
@@ -133,7 +131,7 @@ namespace BelleTo.Net.CH9121
             }
             for (; i < 6; i++)
             {
-                dataToSend.Add((byte)0);
+                dataToSend.Add(0);
             }
             if (ArgByte != null)
             {
@@ -147,7 +145,7 @@ namespace BelleTo.Net.CH9121
                 }
             }
             byte[] sndbyte = new byte[285];
-            Array.Copy(dataToSend.ToArray(), sndbyte, dataToSend.ToArray().Length);
+            Array.Copy(dataToSend.ToArray(), sndbyte, dataToSend.Count);
             return sndbyte;
         }
     }
@@ -194,7 +192,7 @@ namespace BelleTo.Net.CH9121
             {
                 // Replies too short to hold the second port block at offset 169 are ignored.
                 if (e.Datagram.Length < 169 + Marshal.SizeOf(ParamPort)) return;
-                if (Encoding.Default.GetString(e.Datagram, 0, 16).Contains("CH9121_CFG_FLAG") && e.Datagram[16] == 0x82)
+                if (Encoding.Default.GetString(e.Datagram, 0, 16).Contains(NetDevCommCH.CH9121_CFG_FLAG) && e.Datagram[16] == NetDevCommCH.ACK_GET)
                 {
                     Console.WriteLine("recv GetParam: " + NetConvert.ByteArrayToHexString(e.Datagram));
                     // Hardware settings start at 30, the first port at 104 and the second at 169,
@@ -246,7 +244,7 @@ namespace BelleTo.Net.CH9121
                 delay++;
                 // A timeout returns 10, which is kept apart from the reply codes.
                 if (delay >= DelayTime / 10) return 10;
-            };
+            }
             return IsReceived;
         }
         /// <summary>
@@ -255,7 +253,7 @@ namespace BelleTo.Net.CH9121
         public int GetParam(NetParam param)
         {
             if (param.MAC.Length == 0) return 3;
-            byte[] SendDatGP = NetDevCommCH.BuildCmdPacketByte("CH9121_CFG_FLAG", NetDevCommCH.CMD_GET, param.MAC, null, null);
+            byte[] SendDatGP = NetDevCommCH.BuildCmdPacketByte(NetDevCommCH.CH9121_CFG_FLAG, NetDevCommCH.CMD_GET, param.MAC, null, null);
             Console.WriteLine("send remoteipe: " + param.RemoteIPE.ToString() + "send GetParam: " + NetConvert.ByteArrayToHexString(SendDatGP));
             return SendAndWaitRecv(param.RemoteIPE, SendDatGP);
         }
@@ -274,7 +272,7 @@ namespace BelleTo.Net.CH9121
             Para.AddRange(ppt);
             // Writes hardware, first port and second port in the same order they are read, and
             // returns whatever the send returns without waiting for an acknowledgement.
-            byte[] SendDatSP = NetDevCommCH.BuildCmdPacketByte("CH9121_CFG_FLAG", NetDevCommCH.CMD_SET, param.MAC, null, Para.ToArray());
+            byte[] SendDatSP = NetDevCommCH.BuildCmdPacketByte(NetDevCommCH.CH9121_CFG_FLAG, NetDevCommCH.CMD_SET, param.MAC, null, Para.ToArray());
             Console.WriteLine("send SetParam: " + NetConvert.ByteArrayToHexString(SendDatSP));
             return Send(param.RemoteIPE, SendDatSP);
         }

@@ -26,28 +26,25 @@ namespace BelleTo.Net.UsrNet
         /// <summary>
         /// InputData
         /// </summary>
-        public static NetParam InputData(NetParam iBctParam, byte[] dat)
+        public static NetParam InputData(NetParam param, byte[] dat)
         {
-            // NetParam is assigned, not copied, so if it is a class the caller's object is changed
-            // here, including IsBoardCasted being cleared when the packet does not match.
-            NetParam bctparam = iBctParam;
-            bctparam.IsBoardCasted = false;
+            // The caller's object is changed here, including IsBoardCasted being cleared when the
+            // packet does not match.
+            param.IsBoardCasted = false;
             // A search reply is exactly 36 bytes, starts with 0xFF, carries 36 in the length byte
             // and has 0x01 as the command; the fields begin at offset 3.
             if (dat.Length == 36 && dat[0] == 0xFF && dat[1] == 36 && dat[2] == 0x01)
             {
                 NetDevParamU ping = NetConvert.BytesToStruct<NetDevParamU>(dat, 3);
-                bctparam.IP = NetConvert.BytesToIP(ping.RemAddr, 0, false);
-                bctparam.MAC = NetConvert.ByteArrayToHexString(ping.MacAddr).Replace(" ","");
-                // A firmware version that cannot be read as a dotted number becomes an empty
-                // string rather than null.
-                bctparam.VER = NetConvert.BytesToIP(ping.FiremwareVer, 0, false) ?? "";
-                bctparam.DEV = Encoding.Default.GetString(ping.Title, 0, ping.Title.Length);
-                bctparam.IsBoardCasted = true;
-                bctparam.Type = BctType.UD_NET;
-                return bctparam;
+                param.IP = NetConvert.BytesToIP(ping.RemAddr, 0, false);
+                param.MAC = NetConvert.ByteArrayToHexString(ping.MacAddr).Replace(" ","");
+                param.VER = NetConvert.BytesToIP(ping.FiremwareVer, 0, false);
+                param.DEV = Encoding.Default.GetString(ping.Title, 0, ping.Title.Length);
+                param.IsBoardCasted = true;
+                param.Type = BctType.UD_NET;
+                return param;
             }
-            return iBctParam;
+            return param;
         }
     }
     /// <summary>
@@ -194,11 +191,11 @@ namespace BelleTo.Net.UsrNet
                     }
                     // A short reply with 0x4B in the fourth byte counts as accepted (1); 0x50
                     // counts as refused (2).
-                    if (e.Datagram[0] == 255 && e.Datagram[1] == 0x01 && e.Datagram[3] == (byte)0x4b)
+                    if (e.Datagram[0] == 255 && e.Datagram[1] == 0x01 && e.Datagram[3] == 0x4b)
                     {
                         IsReceived = 1;
                     }
-                    else if (e.Datagram[0] == 255 && e.Datagram[1] == 0x01 && e.Datagram[3] == (byte)0x50) 
+                    else if (e.Datagram[0] == 255 && e.Datagram[1] == 0x01 && e.Datagram[3] == 0x50) 
                     {
                         IsReceived = 2;
                     }
@@ -243,7 +240,7 @@ namespace BelleTo.Net.UsrNet
                 System.Threading.Thread.Sleep(10);
                 delay++;
                 if (delay >= DelayTime / 10) break;
-            };
+            }
             return IsReceived;
         }
         /// <summary>

@@ -72,7 +72,7 @@ namespace BelleTo.Net.UsrWifi
                 delay++;
                 if (delay >= delaytime / 10)
                     return false;
-            };
+            }
             rcvData = System.Text.Encoding.Default.GetString(RecvBuff);
 
             // Line breaks are removed so callers can compare the reply as a single line.
@@ -95,7 +95,7 @@ namespace BelleTo.Net.UsrWifi
                 System.Threading.Thread.Sleep(10);
                 delay++;
                 if (delay >= DelayTime / 10) return false ;
-            };
+            }
             IsReceived = 0;
             delay = 0;
             m_UdpCli.Send(param.RemoteIPE, System.Text.Encoding.Default.GetBytes("+ok"));
@@ -105,7 +105,7 @@ namespace BelleTo.Net.UsrWifi
                 delay++;
                 // The second wait counts afresh and is half as long as the first.
                 if (delay >= DelayTime / 20) return false;
-            };
+            }
             return true;
         }
         public void Send(string remoteip, int remoteport, byte[] buf)
