@@ -104,12 +104,12 @@ namespace BelleTo.Net.CH9121
             i = 0;
             if (remotemac != null)
             {
-                byte[] value1 = NetConvert.HexStringToByteArray(remotemac);
-                if (value1 != null)
+                byte[] remoteMacBytes = NetConvert.HexStringToByteArray(remotemac);
+                if (remoteMacBytes != null)
                 {
-                    for (i = 0; i < Math.Min(6, value1.Length); i++)
+                    for (i = 0; i < Math.Min(6, remoteMacBytes.Length); i++)
                     {
-                        dataToSend.Add(value1[i]);
+                        dataToSend.Add(remoteMacBytes[i]);
                     }
                 }
             }
@@ -120,12 +120,12 @@ namespace BelleTo.Net.CH9121
             i = 0;
             if (localmac != null)
             {
-                byte[] value2 = NetConvert.HexStringToByteArray(localmac);
-                if (value2 != null)
+                byte[] localMacBytes = NetConvert.HexStringToByteArray(localmac);
+                if (localMacBytes != null)
                 {
-                    for (i = 0; i < Math.Min(6, value2.Length); i++)
+                    for (i = 0; i < Math.Min(6, localMacBytes.Length); i++)
                     {
-                        dataToSend.Add(value2[i]);
+                        dataToSend.Add(localMacBytes[i]);
                     }
                 }
             }
@@ -137,7 +137,7 @@ namespace BelleTo.Net.CH9121
             {
                 // The length is cut to a byte, so arguments over 255 bytes have a wrong length and
                 // are cut; the whole packet also has to fit in 285 bytes or Array.Copy throws.
-                byte ArgLen = (byte)(ArgByte.Length);
+                byte ArgLen = (byte)ArgByte.Length;
                 dataToSend.Add(ArgLen);
                 for (i = 0; i < Math.Min(255, (int)ArgLen); i++)
                 {
