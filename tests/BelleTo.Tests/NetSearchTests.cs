@@ -46,7 +46,7 @@ namespace BelleTo.Tests
                 new byte[] { 0xFF, 36, 0x01 },
                 usrNet.Take(35).ToArray(),
                 chShort,
-                Net.CH9121.NetDevCommCH.BuildCmdPacketByte("CH9121_CFG_FLAG", Net.CH9121.NetDevCommCH.NAK_SEARCH, null, null, new byte[] { 10, 0, 0, 1, (byte)'C' }),
+                Net.CH9121.NetDevCommCH.BuildCmdPacketByte(Net.CH9121.NetDevCommCH.CH9121_CFG_FLAG, Net.CH9121.NetDevCommCH.NAK_SEARCH, null, null, new byte[] { 10, 0, 0, 1, (byte)'C' }),
                 new byte[] { 0x7C, 0xFF, 0xFF, 231, 0, 9, (byte)'1' },
                 NetConvert.BuildCmdPacketByte(124, 1, 0x82, 0, Encoding.ASCII.GetBytes("1,2,3,4")),
                 Encoding.ASCII.GetBytes("10.0.0.1,ACCF23"),
